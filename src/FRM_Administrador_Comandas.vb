@@ -73,19 +73,19 @@ Partial Public Class FRM_Adm
             Call UsarCLS.AtualizaVersao(False)
 
             If Not Directory.Exists("C:\Ms\Comandas") Then
-                Directory.CreateDirectory("C:\Ms\Comandas")
+                Directory.CreateDirectory("C:/Ms/Comandas")
             End If
 
             If Not Directory.Exists("C:\Ms\Comandas\Resp") Then
-                Directory.CreateDirectory("C:\Ms\Comandas\Resp")
+                Directory.CreateDirectory("C:/Ms/Comandas/Resp")
             End If
 
             If Not Directory.Exists("C:\Ms\Comandas\Setores") Then
-                Directory.CreateDirectory("C:\Ms\Comandas\Setores")
+                Directory.CreateDirectory("C:/Ms/Comandas/Setores")
             End If
 
             Try
-                Dim Aguardar As Integer = CInt(UsarCLS.LeDadoArquivoIni("CONFIGURACOES GERAIS", "AguardarInicializar", "0", "c:\ms\sellerionet\C:\Ms\Comandas\Setores\Setor.ini"))
+                Dim Aguardar As Integer = CInt(UsarCLS.LeDadoArquivoIni("CONFIGURACOES GERAIS", "AguardarInicializar", "0", "C:\Ms\Comandas\Setores\Setor.ini"))
 
                 If Aguardar > 0 Then
                     System.Threading.Thread.Sleep(1000 * Aguardar)
@@ -734,7 +734,7 @@ Partial Public Class FRM_Adm
                     End Try
 
                     Try
-                        If IO.File.Exists("C:\Ms\Comandas\" & fi.Name) Then
+                        If IO.File.Exists(fi.FullName) Then
                             Kill("C:\Ms\Comandas\" & fi.Name)
                         End If
 
@@ -770,7 +770,7 @@ Partial Public Class FRM_Adm
                 End Try
 
                 Try
-                    If IO.File.Exists("C:\Ms\Comandas\" & fi.Name) Then
+                    If IO.File.Exists(fi.FullName) Then
                         Kill("C:\Ms\Comandas\" & fi.Name)
                     End If
 
@@ -839,7 +839,7 @@ Partial Public Class FRM_Adm
                     End Try
 
                     Try
-                        If IO.File.Exists("C:\Ms\Comandas\" & fi.Name) Then
+                        If IO.File.Exists(fi.FullName) Then
                             Kill("C:\Ms\Comandas\" & fi.Name)
                         End If
                     Catch ex As Exception
@@ -859,7 +859,7 @@ Partial Public Class FRM_Adm
             End Try
 
             Try
-                If IO.File.Exists("C:\Ms\Comandas\" & fi.Name) Then
+                If IO.File.Exists(fi.FullName) Then
                     Kill("C:\Ms\Comandas\" & fi.Name)
                 End If
             Catch ex As Exception

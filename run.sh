@@ -9,8 +9,8 @@ export MONO_IOMAP=all LANG=pt_BR.UTF-8
 PORTA=${PORTA:-14333} # the SQL Server stand-in's port
 
 build() {
-  dotnet build -c Release -v q -nologo src/AdministradorComandas.vbproj
-  dotnet build -c Release -v q -nologo stubs/SqlServer/SqlServerStandIn.vbproj
+  dotnet build -c Release -v q -nologo -clp:ErrorsOnly src/AdministradorComandas.vbproj
+  dotnet build -c Release -v q -nologo -clp:ErrorsOnly stubs/SqlServer/SqlServerStandIn.vbproj
 }
 
 # Lays out drive/ (C:\Ms\Comandas\Resp, \Setores, C:\Ms\Sellerionet, a link for each spelling the code uses).
@@ -35,7 +35,7 @@ case "$1" in
   build) build ;;
   test)
     build
-    dotnet build -c Release -v q -nologo tests/AdministradorComandas.Tests.vbproj
+    dotnet build -c Release -v q -nologo -clp:ErrorsOnly tests/AdministradorComandas.Tests.vbproj
     rm -rf "$ROOT/drive-tests"; drive "$ROOT/drive-tests"; sqlserver "$ROOT/drive-tests"; trap 'kill $SQLPID 2>/dev/null || true' EXIT
     cd "$ROOT/drive-tests" && x mono "$ROOT/tests/bin/Release/net48/AdministradorComandas.Tests.exe" ;;
   start)

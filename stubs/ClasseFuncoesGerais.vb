@@ -195,7 +195,8 @@ Namespace Global.ClassesSelleRioNet
 
 #Region " Banco de dados "
 
-        ' Runs a statement with parameters given as name, value pairs; the rows affected, or -1 on error.
+        ' Runs a statement with parameters given as name, value pairs; the rows affected (0 when the server
+        ' counts none, as for EXEC), or -1 on error.
         Private Function Executa(ByVal Conexao As String, ByVal SQL As String, ByVal ParamArray Parametros() As Object) As Integer
             Try
                 Using CN As New SqlConnection(Conexao), CM As New SqlCommand(SQL, CN)
@@ -204,7 +205,7 @@ Namespace Global.ClassesSelleRioNet
                     Next
                     CM.CommandTimeout = 0
                     CN.Open()
-                    Return CM.ExecuteNonQuery()
+                    Return Math.Max(CM.ExecuteNonQuery(), 0)
                 End Using
             Catch ex As Exception
                 MENSAGEM_ERRO = ex.Message
@@ -315,6 +316,11 @@ Namespace Global.ClassesSelleRioNet
                 Executa(ConexaoDados, "INSERT INTO [Versões] ([Programa], [Versão], [Computador], [Data]) VALUES (@Programa, @Versao, @Computador, GETDATE())", "@Programa", Programa, "@Versao", Reflection.Assembly.GetEntryAssembly().GetName().Version.ToString, "@Computador", ConsultaNomePC)
             End If
         End Sub
+
+        ' True when the linked server Servidor answers on the server of Conexao.
+        Public Function linkedValida(ByVal Servidor As String, ByVal Conexao As String) As Boolean
+            Return Executa(Conexao, "EXEC sp_testlinkedserver @Servidor", "@Servidor", Servidor) >= 0
+        End Function
 
 #End Region
 

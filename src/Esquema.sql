@@ -62,3 +62,10 @@ GO
 CREATE PROCEDURE Vendas_Geral_Troca_Preco_Maior @Mesa int, @Contador int, @Preco money AS
 UPDATE [Movimentação] SET [Preço] = @Preco WHERE [Mesa] = @Mesa AND [Contador Inteiros] = @Contador AND [Gerado] = 0
 GO
+-- Consultas
+CREATE TABLE [Status Números] ([Número] int, [Terminal] varchar(10), [Tipo] varchar(20), [Data] datetime)
+GO
+CREATE TABLE [Happy Hour] ([Loja] int, [Código Produto] int, [Desconto] float DEFAULT 0)
+GO
+ALTER TABLE [Movimentação] ADD [Desconto] money DEFAULT 0
+GO

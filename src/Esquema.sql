@@ -62,3 +62,16 @@ GO
 CREATE PROCEDURE Vendas_Geral_Troca_Preco_Maior @Mesa int, @Contador int, @Preco money AS
 UPDATE [Movimentação] SET [Preço] = @Preco WHERE [Mesa] = @Mesa AND [Contador Inteiros] = @Contador AND [Gerado] = 0
 GO
+-- Vendas
+ALTER TABLE [Movimentação] ADD [Observação] varchar(100)
+GO
+ALTER TABLE [Estoque] ADD [Hora Inicial Venda] varchar(5)
+GO
+ALTER TABLE [Estoque] ADD [Hora Final Venda] varchar(5)
+GO
+CREATE TABLE [Promoções] ([Código Produto] int, [Loja] int, [Hora Inicial] varchar(5), [Hora Final] varchar(5), [Preço Promoção] money)
+GO
+CREATE TABLE [Clientes] ([Código Cliente] int, [Loja] int, [Saldo Pré Pago] money DEFAULT 0)
+GO
+CREATE TABLE [Impressos GECF] ([Comando] varchar(10), [Data] datetime, [Computador] varchar(100), [Número] int, [Tipo] varchar(20), [Texto] text, [Descrição] varchar(100), [Impresso] bit DEFAULT 0)
+GO

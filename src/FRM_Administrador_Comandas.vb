@@ -198,6 +198,7 @@ Partial Public Class FRM_Adm
         For Each fi In di.GetFiles("*.txt")
 
             RESPOSTA = ""
+            MensagemErro = ""
 
             If Not ValidaArquivoLiberado("C:\Ms\Comandas\", fi.Name, "ren.txt") Then Continue For
 

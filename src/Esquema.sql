@@ -10,13 +10,13 @@ CREATE TABLE [Cartoes Gerados] ([Cartão] int PRIMARY KEY, [Código Cliente] int
 GO
 CREATE TABLE [Espera] ([Nº Controle] int, [Número Pessoas] int, [Nome] varchar(100), [Data Operação] datetime, [Reserva] varchar(100), [Data Fim] datetime, [Encerrado] bit DEFAULT 0)
 GO
-CREATE TABLE [Movimentação] ([Mesa] int, [Situação] varchar(20), [Encerrado] bit DEFAULT 0, [Gerado] bit DEFAULT 0, [Código Produto] int, [Nome Produto] varchar(100), [Quantidade] float, [Preço] money, [Contador Inteiros] int, [Cobrar Serviço] bit DEFAULT 1, [Terminal] varchar(10), [Código Funcionário] int, [Nome Funcionário] varchar(100), [Loja] int, [Data Movimento] datetime)
+CREATE TABLE [Movimentação] ([Mesa] int, [Situação] varchar(20), [Encerrado] bit DEFAULT 0, [Gerado] bit DEFAULT 0, [Código Produto] int, [Nome Produto] varchar(100), [Quantidade] float, [Preço] money, [Contador Inteiros] int, [Cobrar Serviço] bit DEFAULT 1, [Terminal] varchar(10), [Código Funcionário] int, [Nome Funcionário] varchar(100), [Loja] int, [Data Movimento] datetime, [Desconto] money DEFAULT 0, [Observação] varchar(100))
 GO
 CREATE TABLE [Mesas Agrupadas] ([Mesa Principal] int, [Mesa Agrupada] int)
 GO
 CREATE TABLE [Coletores] ([Coletor] int PRIMARY KEY, [GUID] varchar(50), [Hora] varchar(20), [Loja] varchar(50), [SelleRio] int, [Versão] varchar(20), [Data] datetime, [Pocket] bit, [X64] bit)
 GO
-CREATE TABLE [Estoque] ([Código Produto] int, [Loja] int, [Nome Produto] varchar(100), [Preço Venda] money DEFAULT 0, [Créditos] float DEFAULT 0, [Imposto] varchar(10), [Tributo] varchar(10), [Cobrar Serviço] bit DEFAULT 1, [Cobrar Consumação] bit DEFAULT 1, [Quantidade Estoque] float DEFAULT 0, [Produto Composto] bit DEFAULT 0, [Processado] bit DEFAULT 0, [Estoque OnLine] bit DEFAULT 0, [Quantidade Venda] float DEFAULT 0, [Menor de Idade] bit DEFAULT 0, [Permitir Venda Fracionada] bit DEFAULT 0, [Pesável] bit DEFAULT 0, [Unidade] varchar(5), [Grupo] int, [Subgrupo] int)
+CREATE TABLE [Estoque] ([Código Produto] int, [Loja] int, [Nome Produto] varchar(100), [Preço Venda] money DEFAULT 0, [Créditos] float DEFAULT 0, [Imposto] varchar(10), [Tributo] varchar(10), [Cobrar Serviço] bit DEFAULT 1, [Cobrar Consumação] bit DEFAULT 1, [Quantidade Estoque] float DEFAULT 0, [Produto Composto] bit DEFAULT 0, [Processado] bit DEFAULT 0, [Estoque OnLine] bit DEFAULT 0, [Quantidade Venda] float DEFAULT 0, [Menor de Idade] bit DEFAULT 0, [Permitir Venda Fracionada] bit DEFAULT 0, [Pesável] bit DEFAULT 0, [Unidade] varchar(5), [Grupo] int, [Subgrupo] int, [Hora Inicial Venda] varchar(5), [Hora Final Venda] varchar(5))
 GO
 CREATE TABLE [Funcionários] ([Código Funcionário] int, [Loja] int, [Nome Funcionário] varchar(100), [Senha] varchar(50), [Membro de Perfil] int DEFAULT 0)
 GO
@@ -62,10 +62,13 @@ GO
 CREATE PROCEDURE Vendas_Geral_Troca_Preco_Maior @Mesa int, @Contador int, @Preco money AS
 UPDATE [Movimentação] SET [Preço] = @Preco WHERE [Mesa] = @Mesa AND [Contador Inteiros] = @Contador AND [Gerado] = 0
 GO
--- Consultas
 CREATE TABLE [Status Números] ([Número] int, [Terminal] varchar(10), [Tipo] varchar(20), [Data] datetime)
 GO
 CREATE TABLE [Happy Hour] ([Loja] int, [Código Produto] int, [Desconto] float DEFAULT 0)
 GO
-ALTER TABLE [Movimentação] ADD [Desconto] money DEFAULT 0
+CREATE TABLE [Promoções] ([Código Produto] int, [Loja] int, [Hora Inicial] varchar(5), [Hora Final] varchar(5), [Preço Promoção] money)
+GO
+CREATE TABLE [Clientes] ([Código Cliente] int, [Loja] int, [Saldo Pré Pago] money DEFAULT 0)
+GO
+CREATE TABLE [Impressos GECF] ([Comando] varchar(10), [Data] datetime, [Computador] varchar(100), [Número] int, [Tipo] varchar(20), [Texto] text, [Descrição] varchar(100), [Impresso] bit DEFAULT 0)
 GO

@@ -1,7 +1,6 @@
 ' Part of the stand-in for the maker's general-functions library (ClassesSelleRioNet.ClasseFuncoesGerais):
 ' the lookups, locks, happy hour, waiting-list ticket and operator rights that the requests reach,
 ' written from their callers.
-Imports System.Data.SqlClient
 
 Namespace Global.ClassesSelleRioNet
 
@@ -10,14 +9,7 @@ Namespace Global.ClassesSelleRioNet
         ' Runs a SELECT with parameters given as name, value pairs; its first table, or Nothing on error.
         Private Function Consulta(ByVal Conexao As String, ByVal SQL As String, ByVal ParamArray Parametros() As Object) As DataTable
             Try
-                Using CN As New SqlConnection(Conexao), Da As New SqlDataAdapter(SQL, CN)
-                    For I As Integer = 0 To Parametros.Length - 2 Step 2
-                        Da.SelectCommand.Parameters.AddWithValue(CStr(Parametros(I)), If(Parametros(I + 1), DBNull.Value))
-                    Next
-                    Dim Tabela As New DataTable
-                    Da.Fill(Tabela)
-                    Return Tabela
-                End Using
+                Return Tabela(Conexao, SQL, Parametros)
             Catch ex As Exception
                 MENSAGEM_ERRO = ex.Message
                 Return Nothing

@@ -2,26 +2,12 @@
 ' the members behind the pockets' orders (pedido), bills (Conta) and cancellations (Cancelamento),
 ' written from their callers (GravaPedido, ProdutoInsert, ContaImprimeADM, DeletaProduto, CancelaTudo).
 ' The items live in [Movimentação]; prints go to the printer named in the sector INI, section [IMPRESSORA].
-Imports System.Data.SqlClient
 
 Namespace Global.ClassesSelleRioNet
 
     Partial Public Class ClasseFuncoesGerais
 
 #Region " Apoio "
-
-        ' The rows of a query whose parameters are given as name, value pairs.
-        Private Function Tabela(ByVal Conexao As String, ByVal SQL As String, ByVal ParamArray Parametros() As Object) As DataTable
-            Dim T As New DataTable
-            Using CN As New SqlConnection(Conexao), CM As New SqlCommand(SQL, CN), DA As New SqlDataAdapter(CM)
-                For I As Integer = 0 To Parametros.Length - 2 Step 2
-                    CM.Parameters.AddWithValue(CStr(Parametros(I)), If(Parametros(I + 1), DBNull.Value))
-                Next
-                CM.CommandTimeout = 0
-                DA.Fill(T)
-            End Using
-            Return T
-        End Function
 
         ' Executa, raising the server's error (so a Try/Catch of the member reports it).
         Private Sub Grava(ByVal Conexao As String, ByVal SQL As String, ByVal ParamArray Parametros() As Object)
@@ -255,7 +241,7 @@ Namespace Global.ClassesSelleRioNet
                 ByVal Opcao30 As Boolean, ByVal Opcao31 As Boolean, ByVal Texto32 As String) As Boolean
             Try
                 TextoCaixaECF = ""
-                Dim T As DataTable = Tabela(Conexao, "SELECT [Quantidade], [Nome Produto], [Preço] FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Gerado] = 0 AND [Encerrado] = 1 ORDER BY [Contador Inteiros], [Código Produto]", "@Mesa", Numero_(Numero))
+                Dim T As DataTable = Tabela(Conexao, "SELECT [Quantidade], [Nome Produto], [Preço], [Desconto] FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Gerado] = 0 AND [Encerrado] = 1 ORDER BY [Contador Inteiros], [Código Produto]", "@Mesa", Numero_(Numero))
                 If T.Rows.Count = 0 Then
                     MENSAGEM_ERRO = "Sem consumo !"
                     Return False
@@ -266,7 +252,7 @@ Namespace Global.ClassesSelleRioNet
                 If Nome <> "" Then Texto &= Nome & qln
                 Dim Subtotal As Double = 0
                 For Each R As DataRow In T.Rows
-                    Dim Item As Double = Math.Round(CDbl2(R(0)) * CDbl2(R(2)), 2)
+                    Dim Item As Double = Math.Round(CDbl2(R(0)) * CDbl2(R(2)) - CDbl2(R(3)), 2)
                     Subtotal += Item
                     Texto &= Formata_Texto_Fixo(CStr(CDbl2(R(0))), 6, 0) & " " & Formata_Texto_Fixo(CStr(R(1)), 22, 1) & Valor_(Item, 11) & qln
                 Next

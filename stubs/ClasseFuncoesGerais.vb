@@ -213,6 +213,19 @@ Namespace Global.ClassesSelleRioNet
             End Try
         End Function
 
+        ' The rows of a query whose parameters are given as name, value pairs.
+        Private Function Tabela(ByVal Conexao As String, ByVal SQL As String, ByVal ParamArray Parametros() As Object) As DataTable
+            Dim T As New DataTable
+            Using CN As New SqlConnection(Conexao), CM As New SqlCommand(SQL, CN), DA As New SqlDataAdapter(CM)
+                For I As Integer = 0 To Parametros.Length - 2 Step 2
+                    CM.Parameters.AddWithValue(CStr(Parametros(I)), If(Parametros(I + 1), DBNull.Value))
+                Next
+                CM.CommandTimeout = 0
+                DA.Fill(T)
+            End Using
+            Return T
+        End Function
+
         Public Function RetornaDataSet(ByVal Conexao As String, ByVal SQL As String, ByVal Mensagem As Boolean) As DataSet
             Dim Ds As New DataSet
             Using CN As New SqlConnection(Conexao), Da As New SqlDataAdapter(SQL, CN)

@@ -14,10 +14,6 @@ Namespace Global.ClassesSelleRioNet
             If Executa(Conexao, SQL, Parametros) < 0 Then Throw New Exception(MENSAGEM_ERRO)
         End Sub
 
-        Private Function Numero_(ByVal Numero As Object) As Long
-            Return CLng(CDbl2(Numero))
-        End Function
-
         ' Terminal as the items store it (ProdutoInsert stores CStr of a Short: "07" is "7").
         Private Function Terminal_(ByVal Terminal As Object) As String
             Dim T As String = Trim(CStr(Terminal))
@@ -40,12 +36,12 @@ Namespace Global.ClassesSelleRioNet
         ' Total (Quantidade x Preço) of the number's unpaid items: only those that charge service if SoServico;
         ' only the closed ones (the bill's) unless Digitados (also the orders being typed, for limits).
         Private Function Consumido(ByVal Conexao As String, ByVal Numero As String, ByVal SoServico As Boolean, Optional ByVal Digitados As Boolean = False) As Double
-            Return CDbl2(Tabela(Conexao, "SELECT ISNULL(SUM([Quantidade] * [Preço]), 0) FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Gerado] = 0" & If(Digitados, "", " AND [Encerrado] = 1") & If(SoServico, " AND [Cobrar Serviço] = 1", ""), "@Mesa", Numero_(Numero)).Rows(0)(0))
+            Return CDbl2(Tabela(Conexao, "SELECT ISNULL(SUM([Quantidade] * [Preço]), 0) FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Gerado] = 0" & If(Digitados, "", " AND [Encerrado] = 1") & If(SoServico, " AND [Cobrar Serviço] = 1", ""), "@Mesa", Num(Numero)).Rows(0)(0))
         End Function
 
         ' What a card still owes to reach its minimum consumption (0 for a number that is no generated card).
         Private Function FaltaConsumacao(ByVal Conexao As String, ByVal Numero As String, ByVal Individual As Boolean) As Double
-            Dim T As DataTable = Tabela(Conexao, "SELECT [Valor Consumação Homem], [Valor Consumação Mulher], [Homem], [Consumação] FROM [Cartoes Gerados] WHERE [Cartão] = @Cartao", "@Cartao", Numero_(Numero))
+            Dim T As DataTable = Tabela(Conexao, "SELECT [Valor Consumação Homem], [Valor Consumação Mulher], [Homem], [Consumação] FROM [Cartoes Gerados] WHERE [Cartão] = @Cartao", "@Cartao", Num(Numero))
             If T.Rows.Count = 0 Then Return 0
             Dim Minimo As Double = CDbl2(If(Individual, T.Rows(0)(3), If(CBool2(T.Rows(0)(2)), T.Rows(0)(0), T.Rows(0)(1))))
             Return Math.Max(0, Math.Round(Minimo - Consumido(Conexao, Numero, False), 2))
@@ -62,7 +58,7 @@ Namespace Global.ClassesSelleRioNet
         ' The highest item counter of the number's unpaid items ("0" when none).
         Public Function ValidaContadorMaximo(ByVal Conexao As String, ByVal Numero As String) As String
             Try
-                Return CStr(CLng(CDbl2(Tabela(Conexao, "SELECT ISNULL(MAX([Contador Inteiros]), 0) FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Gerado] = 0", "@Mesa", Numero_(Numero)).Rows(0)(0))))
+                Return CStr(CLng(CDbl2(Tabela(Conexao, "SELECT ISNULL(MAX([Contador Inteiros]), 0) FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Gerado] = 0", "@Mesa", Num(Numero)).Rows(0)(0))))
             Catch ex As Exception
                 MontaMsgErro(ex.Message, False)
                 Return "0"
@@ -74,14 +70,14 @@ Namespace Global.ClassesSelleRioNet
         Public Function VendaCalculoDesconto(ByVal Conexao As String, ByVal CodigoProduto As String, ByVal PrecoTabela As Double, ByVal Loja As String, ByVal LicencaPromocao As Boolean, ByRef Preco As String) As Boolean
             Try
                 Dim Agora As String = Format(Now, "HH:mm")
-                Dim T As DataTable = Tabela(Conexao, "SELECT [Hora Inicial Venda], [Hora Final Venda] FROM [Estoque] WHERE [Código Produto] = @Codigo AND [Loja] = @Loja", "@Codigo", Numero_(CodigoProduto), "@Loja", Numero_(Loja))
+                Dim T As DataTable = Tabela(Conexao, "SELECT [Hora Inicial Venda], [Hora Final Venda] FROM [Estoque] WHERE [Código Produto] = @Codigo AND [Loja] = @Loja", "@Codigo", Num(CodigoProduto), "@Loja", Num(Loja))
                 If T.Rows.Count > 0 AndAlso Not NoHorario(T.Rows(0)(0), T.Rows(0)(1), Agora) Then
                     MENSAGEM_ERRO = "Fora horário !"
                     Return False
                 End If
                 Preco = CStr(PrecoTabela)
                 If LicencaPromocao Then
-                    For Each R As DataRow In Tabela(Conexao, "SELECT [Hora Inicial], [Hora Final], [Preço Promoção] FROM [Promoções] WHERE [Código Produto] = @Codigo AND [Loja] = @Loja", "@Codigo", Numero_(CodigoProduto), "@Loja", Numero_(Loja)).Rows
+                    For Each R As DataRow In Tabela(Conexao, "SELECT [Hora Inicial], [Hora Final], [Preço Promoção] FROM [Promoções] WHERE [Código Produto] = @Codigo AND [Loja] = @Loja", "@Codigo", Num(CodigoProduto), "@Loja", Num(Loja)).Rows
                         If NoHorario(R(0), R(1), Agora) Then Preco = CStr(CDbl2(R(2))) : Exit For
                     Next
                 End If
@@ -122,7 +118,7 @@ Namespace Global.ClassesSelleRioNet
         ' consumed (orders being typed included) plus this item, with the service where it is charged.
         Public Function ConsultaSaldoDisponivel(ByVal Numero As String, ByVal ValorItem As String, ByVal Cliente As String, ByVal LojaCliente As String, ByVal Mensagem As Boolean, ByVal ItemCobraServico As Boolean, ByVal Opcao6 As Boolean, ByVal PrecoMaior As Boolean, ByVal ValorServico As Double, ByVal CobrarServico As Boolean) As Boolean
             Try
-                Dim T As DataTable = Tabela(ConexaoDados, "SELECT [Saldo Pré Pago] FROM [Clientes] WHERE [Código Cliente] = @Cliente AND [Loja] = @Loja", "@Cliente", Numero_(Cliente), "@Loja", Numero_(LojaCliente))
+                Dim T As DataTable = Tabela(ConexaoDados, "SELECT [Saldo Pré Pago] FROM [Clientes] WHERE [Código Cliente] = @Cliente AND [Loja] = @Loja", "@Cliente", Num(Cliente), "@Loja", Num(LojaCliente))
                 Dim Saldo As Double = If(T.Rows.Count = 0, 0, CDbl2(T.Rows(0)(0)))
                 Dim Total As Double = Consumido(ConexaoDados, Numero, False, True) + CDbl2(ValorItem)
                 If CobrarServico Then Total += (Consumido(ConexaoDados, Numero, True, True) + If(ItemCobraServico, CDbl2(ValorItem), 0)) * ValorServico / 100
@@ -144,13 +140,13 @@ Namespace Global.ClassesSelleRioNet
                 ByVal Opcao36 As Boolean, ByVal DataMovimentoECF As String, ByVal Opcao38 As Boolean, ByVal HappyHour As Boolean, ByVal CobrarServico As Boolean, ByVal Opcao41 As Boolean,
                 ByVal Texto42 As String) As Boolean
             Try
-                Dim P As DataTable = Tabela(Conexao, "SELECT [Nome Produto], [Cobrar Serviço] FROM [Estoque] WHERE [Código Produto] = @Codigo AND [Loja] = @Loja", "@Codigo", Numero_(CodigoProduto), "@Loja", Numero_(Loja))
+                Dim P As DataTable = Tabela(Conexao, "SELECT [Nome Produto], [Cobrar Serviço] FROM [Estoque] WHERE [Código Produto] = @Codigo AND [Loja] = @Loja", "@Codigo", Num(CodigoProduto), "@Loja", Num(Loja))
                 If P.Rows.Count = 0 Then Throw New Exception("Produto " & CodigoProduto & " invalido !")
                 Grava(Conexao, "INSERT INTO [Movimentação] ([Mesa], [Situação], [Encerrado], [Gerado], [Código Produto], [Nome Produto], [Quantidade], [Preço], [Contador Inteiros], [Cobrar Serviço], [Terminal], [Código Funcionário], [Nome Funcionário], [Loja], [Data Movimento], [Observação]) " &
                       "VALUES (@Mesa, @Situacao, 0, 0, @Codigo, @Nome, @Quantidade, @Preco, @Contador, @Servico, @Terminal, @Funcionario, @NomeFuncionario, @Loja, GETDATE(), @Observacao)",
-                      "@Mesa", Numero_(Numero), "@Situacao", Situacao, "@Codigo", Numero_(CodigoProduto), "@Nome", P.Rows(0)(0), "@Quantidade", CDbl2(Quantidade), "@Preco", CDbl2(Preco),
-                      "@Contador", Numero_(ContadorInteiros), "@Servico", CBool2(P.Rows(0)(1)), "@Terminal", Terminal_(Terminal), "@Funcionario", Numero_(Atendente), "@NomeFuncionario", NomeGarcom,
-                      "@Loja", Numero_(Loja), "@Observacao", Trim(Observacao))
+                      "@Mesa", Num(Numero), "@Situacao", Situacao, "@Codigo", Num(CodigoProduto), "@Nome", P.Rows(0)(0), "@Quantidade", CDbl2(Quantidade), "@Preco", CDbl2(Preco),
+                      "@Contador", Num(ContadorInteiros), "@Servico", CBool2(P.Rows(0)(1)), "@Terminal", Terminal_(Terminal), "@Funcionario", Num(Atendente), "@NomeFuncionario", NomeGarcom,
+                      "@Loja", Num(Loja), "@Observacao", Trim(Observacao))
                 Return True
             Catch ex As Exception
                 MontaMsgErro(ex.Message, Mensagem)
@@ -160,7 +156,7 @@ Namespace Global.ClassesSelleRioNet
 
         ' The cancel key (F8): drops the terminal's order being typed, on Numero or ("0") on every number.
         Public Function ProdutoCanceloF8(ByVal Numero As String, ByVal Terminal As String) As Boolean
-            Return Executa(ConexaoDados, "DELETE FROM [Movimentação] WHERE [Encerrado] = 0 AND [Terminal] = @Terminal AND (@Mesa = 0 OR [Mesa] = @Mesa)", "@Terminal", Terminal_(Terminal), "@Mesa", Numero_(Numero)) >= 0
+            Return Executa(ConexaoDados, "DELETE FROM [Movimentação] WHERE [Encerrado] = 0 AND [Terminal] = @Terminal AND (@Mesa = 0 OR [Mesa] = @Mesa)", "@Terminal", Terminal_(Terminal), "@Mesa", Num(Numero)) >= 0
         End Function
 
         ' Before printing: the order's sector INI must name its kitchen printer ([IMPRESSORA] Cozinha).
@@ -182,7 +178,7 @@ Namespace Global.ClassesSelleRioNet
                 ByVal Expandido As Boolean, ByVal Texto7 As String, ByVal Texto8 As String, ByVal Texto9 As String, ByVal Texto10 As String, ByVal Texto11 As String,
                 ByVal Texto12 As String, ByVal Opcao13 As Boolean, ByVal Opcao14 As Boolean, ByVal Opcao15 As Boolean) As Boolean
             Try
-                Dim T As DataTable = Tabela(Conexao, "SELECT [Quantidade], [Nome Produto], [Observação], [Nome Funcionário] FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Terminal] = @Terminal AND [Encerrado] = 0 ORDER BY [Contador Inteiros], [Código Produto]", "@Mesa", Numero_(Numero), "@Terminal", Terminal_(Terminal))
+                Dim T As DataTable = Tabela(Conexao, "SELECT [Quantidade], [Nome Produto], [Observação], [Nome Funcionário] FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Terminal] = @Terminal AND [Encerrado] = 0 ORDER BY [Contador Inteiros], [Código Produto]", "@Mesa", Num(Numero), "@Terminal", Terminal_(Terminal))
                 If T.Rows.Count = 0 Then Return True
                 Dim Texto As String = "PEDIDO - " & UCase(Tipo) & " " & Numero & qln & "TERMINAL " & Terminal_(Terminal) & "  " & CStr(T.Rows(0)(3)) & qln & Format(Now, "dd/MM/yyyy HH:mm") & qln
                 For Each R As DataRow In T.Rows
@@ -199,7 +195,7 @@ Namespace Global.ClassesSelleRioNet
 
         ' Closes the terminal's order on the number: its items become part of the number (Encerrado = 1).
         Public Function EncerrarPedido(ByVal Conexao As String, ByVal Numero As String, ByVal Terminal As String) As Boolean
-            Return Executa(Conexao, "UPDATE [Movimentação] SET [Encerrado] = 1 WHERE [Mesa] = @Mesa AND [Terminal] = @Terminal AND [Encerrado] = 0", "@Mesa", Numero_(Numero), "@Terminal", Terminal_(Terminal)) >= 0
+            Return Executa(Conexao, "UPDATE [Movimentação] SET [Encerrado] = 1 WHERE [Mesa] = @Mesa AND [Terminal] = @Terminal AND [Encerrado] = 0", "@Mesa", Num(Numero), "@Terminal", Terminal_(Terminal)) >= 0
         End Function
 
 #End Region
@@ -241,12 +237,12 @@ Namespace Global.ClassesSelleRioNet
                 ByVal Opcao30 As Boolean, ByVal Opcao31 As Boolean, ByVal Texto32 As String) As Boolean
             Try
                 TextoCaixaECF = ""
-                Dim T As DataTable = Tabela(Conexao, "SELECT [Quantidade], [Nome Produto], [Preço], [Desconto] FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Gerado] = 0 AND [Encerrado] = 1 ORDER BY [Contador Inteiros], [Código Produto]", "@Mesa", Numero_(Numero))
+                Dim T As DataTable = Tabela(Conexao, "SELECT [Quantidade], [Nome Produto], [Preço], [Desconto] FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Gerado] = 0 AND [Encerrado] = 1 ORDER BY [Contador Inteiros], [Código Produto]", "@Mesa", Num(Numero))
                 If T.Rows.Count = 0 Then
                     MENSAGEM_ERRO = "Sem consumo !"
                     Return False
                 End If
-                Grava(Conexao, "UPDATE [Movimentação] SET [Situação] = @Situacao WHERE [Mesa] = @Mesa AND [Gerado] = 0", "@Situacao", Situacao, "@Mesa", Numero_(Numero))
+                Grava(Conexao, "UPDATE [Movimentação] SET [Situação] = @Situacao WHERE [Mesa] = @Mesa AND [Gerado] = 0", "@Situacao", Situacao, "@Mesa", Num(Numero))
 
                 Dim Texto As String = ConfigNomeFantasia & qln & "CONTA - " & UCase(FrmVenda) & " " & Numero & qln & Identificacao & "  " & Format(Now, "dd/MM/yyyy HH:mm") & qln
                 If Nome <> "" Then Texto &= Nome & qln
@@ -286,7 +282,7 @@ Namespace Global.ClassesSelleRioNet
                 ByVal Opcao30 As Boolean, ByVal Valor31 As Double, ByVal Valor32 As Double, ByVal Opcao33 As Boolean, ByVal Descricao As String) As Boolean
             Try
                 Grava(Conexao, "INSERT INTO [Impressos GECF] ([Comando], [Data], [Computador], [Número], [Tipo], [Texto], [Descrição], [Impresso]) VALUES (@Comando, @Data, @Computador, @Numero, @Tipo, @Texto, @Descricao, 0)",
-                      "@Comando", Comando, "@Data", CDate(Data).ToString("yyyy-MM-dd HH:mm:ss"), "@Computador", Computador, "@Numero", Numero_(Numero), "@Tipo", Tipo, "@Texto", Texto, "@Descricao", Descricao)
+                      "@Comando", Comando, "@Data", CDate(Data).ToString("yyyy-MM-dd HH:mm:ss"), "@Computador", Computador, "@Numero", Num(Numero), "@Tipo", Tipo, "@Texto", Texto, "@Descricao", Descricao)
                 Return True
             Catch ex As Exception
                 MontaMsgErro(ex.Message, Mensagem)
@@ -306,7 +302,7 @@ Namespace Global.ClassesSelleRioNet
                 ByVal Opcao11 As Boolean, ByVal Texto12 As String, ByVal Texto13 As String, ByVal Terminal As String) As Boolean
             Try
                 Dim T As DataTable = Tabela(Conexao, "SELECT MAX([Nome Produto]), SUM([Quantidade]) FROM [Movimentação] WHERE [Mesa] = @Mesa AND [Código Produto] = @Codigo AND [Contador Inteiros] = @Contador AND [Gerado] = 0",
-                                            "@Mesa", Numero_(Numero), "@Codigo", Numero_(CodigoProduto), "@Contador", Numero_(ContadorInteiros))
+                                            "@Mesa", Num(Numero), "@Codigo", Num(CodigoProduto), "@Contador", Num(ContadorInteiros))
                 If IsDBNull(T.Rows(0)(1)) Then
                     MENSAGEM_ERRO = "Item inexistente !"
                     Return False
@@ -334,11 +330,11 @@ Namespace Global.ClassesSelleRioNet
                 ByVal Tipo As String, ByVal Opcao13 As Boolean, ByVal Opcao14 As Boolean, ByVal Opcao15 As Boolean, ByVal Opcao16 As Boolean) As Boolean
             Try
                 Const Item As String = " WHERE [Mesa] = @Mesa AND [Código Produto] = @Codigo AND [Contador Inteiros] = @Contador AND [Gerado] = 0"
-                Dim Total As Double = CDbl2(Tabela(Conexao, "SELECT ISNULL(SUM([Quantidade]), 0) FROM [Movimentação]" & Item, "@Mesa", Numero_(Numero), "@Codigo", Numero_(CodigoProduto), "@Contador", Numero_(ContadorInteiros)).Rows(0)(0))
+                Dim Total As Double = CDbl2(Tabela(Conexao, "SELECT ISNULL(SUM([Quantidade]), 0) FROM [Movimentação]" & Item, "@Mesa", Num(Numero), "@Codigo", Num(CodigoProduto), "@Contador", Num(ContadorInteiros)).Rows(0)(0))
                 Dim Q As Double = CDbl2(Quantidade)
                 If Q <= 0 Or Q > Total Then Q = Total
-                If Total > 0 Then Grava(Conexao, "UPDATE [Movimentação] SET [Quantidade] = [Quantidade] - @Q * [Quantidade] / @Total" & Item, "@Q", Q, "@Total", Total, "@Mesa", Numero_(Numero), "@Codigo", Numero_(CodigoProduto), "@Contador", Numero_(ContadorInteiros))
-                Grava(Conexao, "DELETE FROM [Movimentação]" & Item & " AND [Quantidade] <= 0.0001", "@Mesa", Numero_(Numero), "@Codigo", Numero_(CodigoProduto), "@Contador", Numero_(ContadorInteiros))
+                If Total > 0 Then Grava(Conexao, "UPDATE [Movimentação] SET [Quantidade] = [Quantidade] - @Q * [Quantidade] / @Total" & Item, "@Q", Q, "@Total", Total, "@Mesa", Num(Numero), "@Codigo", Num(CodigoProduto), "@Contador", Num(ContadorInteiros))
+                Grava(Conexao, "DELETE FROM [Movimentação]" & Item & " AND [Quantidade] <= 0.0001", "@Mesa", Num(Numero), "@Codigo", Num(CodigoProduto), "@Contador", Num(ContadorInteiros))
                 Return True
             Catch ex As Exception
                 MontaMsgErro(ex.Message, False)

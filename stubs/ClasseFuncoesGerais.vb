@@ -195,15 +195,21 @@ Namespace Global.ClassesSelleRioNet
 
 #Region " Banco de dados "
 
+        ' A command on CN with no time limit and parameters given as name, value pairs.
+        Private Function Comando(ByVal CN As SqlConnection, ByVal SQL As String, ByVal Parametros() As Object) As SqlCommand
+            Dim CM As New SqlCommand(SQL, CN)
+            For I As Integer = 0 To Parametros.Length - 2 Step 2
+                CM.Parameters.AddWithValue(CStr(Parametros(I)), If(Parametros(I + 1), DBNull.Value))
+            Next
+            CM.CommandTimeout = 0
+            Return CM
+        End Function
+
         ' Runs a statement with parameters given as name, value pairs; the rows affected (0 when the server
         ' counts none, as for EXEC), or -1 on error.
         Private Function Executa(ByVal Conexao As String, ByVal SQL As String, ByVal ParamArray Parametros() As Object) As Integer
             Try
-                Using CN As New SqlConnection(Conexao), CM As New SqlCommand(SQL, CN)
-                    For I As Integer = 0 To Parametros.Length - 2 Step 2
-                        CM.Parameters.AddWithValue(CStr(Parametros(I)), If(Parametros(I + 1), DBNull.Value))
-                    Next
-                    CM.CommandTimeout = 0
+                Using CN As New SqlConnection(Conexao), CM As SqlCommand = Comando(CN, SQL, Parametros)
                     CN.Open()
                     Return Math.Max(CM.ExecuteNonQuery(), 0)
                 End Using
@@ -216,11 +222,7 @@ Namespace Global.ClassesSelleRioNet
         ' The rows of a query whose parameters are given as name, value pairs.
         Private Function Tabela(ByVal Conexao As String, ByVal SQL As String, ByVal ParamArray Parametros() As Object) As DataTable
             Dim T As New DataTable
-            Using CN As New SqlConnection(Conexao), CM As New SqlCommand(SQL, CN), DA As New SqlDataAdapter(CM)
-                For I As Integer = 0 To Parametros.Length - 2 Step 2
-                    CM.Parameters.AddWithValue(CStr(Parametros(I)), If(Parametros(I + 1), DBNull.Value))
-                Next
-                CM.CommandTimeout = 0
+            Using CN As New SqlConnection(Conexao), DA As New SqlDataAdapter(Comando(CN, SQL, Parametros))
                 DA.Fill(T)
             End Using
             Return T
@@ -228,10 +230,7 @@ Namespace Global.ClassesSelleRioNet
 
         Public Function RetornaDataSet(ByVal Conexao As String, ByVal SQL As String, ByVal Mensagem As Boolean) As DataSet
             Dim Ds As New DataSet
-            Using CN As New SqlConnection(Conexao), Da As New SqlDataAdapter(SQL, CN)
-                Da.SelectCommand.CommandTimeout = 0
-                Da.Fill(Ds)
-            End Using
+            Ds.Tables.Add(Tabela(Conexao, SQL))
             Return Ds
         End Function
 

@@ -71,20 +71,20 @@ Namespace Global.ClassesSelleRioNet
 
         ' Takes the number's typing lock for Terminal ([Status Números]); False when another terminal holds it.
         Public Function ValidaStatusNumero(ByVal Conexao As String, ByVal Numero As String, ByVal Terminal As String, ByVal Tipo As String, ByVal Mensagem As Boolean, ByVal Mensagem2 As Boolean) As Boolean
-            Dim T As DataTable = Consulta(Conexao, "SELECT [Terminal] FROM [Status Números] WHERE [Número] = @Numero AND [Terminal] <> @Terminal", "@Numero", Num(Numero), "@Terminal", Trim(Terminal))
+            Dim T As DataTable = Consulta(Conexao, "SELECT [Terminal] FROM [Status Números] WHERE [Número] = @Numero AND [Terminal] <> @Terminal", "@Numero", Num(Numero), "@Terminal", Terminal_(Terminal))
             If T Is Nothing Then Return False
             If T.Rows.Count > 0 Then
                 MontaMsgErro("Em digitação no terminal " & CStr(T.Rows(0)(0)) & " !", Mensagem)
                 Return False
             End If
             If Not StatusNumeroDelete(Conexao, Numero, Terminal, Tipo, Mensagem) Then Return False
-            Return Executa(Conexao, "INSERT INTO [Status Números] ([Número], [Terminal], [Tipo], [Data]) VALUES (@Numero, @Terminal, @Tipo, GETDATE())", "@Numero", Num(Numero), "@Terminal", Trim(Terminal), "@Tipo", Trim(Tipo)) > 0
+            Return Executa(Conexao, "INSERT INTO [Status Números] ([Número], [Terminal], [Tipo], [Data]) VALUES (@Numero, @Terminal, @Tipo, GETDATE())", "@Numero", Num(Numero), "@Terminal", Terminal_(Terminal), "@Tipo", Trim(Tipo)) > 0
         End Function
 
         ' Releases Terminal's lock on the number; number 0: all of Terminal's locks.
         Public Function StatusNumeroDelete(ByVal Conexao As String, ByVal Numero As String, ByVal Terminal As String, ByVal Tipo As String, ByVal Mensagem As Boolean) As Boolean
-            If Num(Numero) = 0 Then Return Executa(Conexao, "DELETE FROM [Status Números] WHERE [Terminal] = @Terminal", "@Terminal", Trim(Terminal)) >= 0
-            Return Executa(Conexao, "DELETE FROM [Status Números] WHERE [Número] = @Numero AND [Terminal] = @Terminal", "@Numero", Num(Numero), "@Terminal", Trim(Terminal)) >= 0
+            If Num(Numero) = 0 Then Return Executa(Conexao, "DELETE FROM [Status Números] WHERE [Terminal] = @Terminal", "@Terminal", Terminal_(Terminal)) >= 0
+            Return Executa(Conexao, "DELETE FROM [Status Números] WHERE [Número] = @Numero AND [Terminal] = @Terminal", "@Numero", Num(Numero), "@Terminal", Terminal_(Terminal)) >= 0
         End Function
 
         ' Recalculates the happy-hour discount ([Movimentação].[Desconto]) of the number's items not yet generated:

@@ -22,10 +22,10 @@ drive() {
   sed "s/127.0.0.1,14333/127.0.0.1,$PORTA/" src/Sellerionet.ini > "$d/C:/Ms/Sellerionet/Sellerionet.ini"; cp src/Setores/*.ini "$d/C:/Ms/Comandas/Setores/"
 }
 
-sqlserver() { # starts the SQL Server stand-in for the folder $1, unless one answers already
-  (echo > /dev/tcp/127.0.0.1/$PORTA) 2>/dev/null && return
+sqlserver() { # starts a SQL Server stand-in of its own for the folder $1 (on the first free port from $PORTA), stopped on exit
+  mkdir -p "$1"; while (echo > /dev/tcp/127.0.0.1/$PORTA) 2>/dev/null; do PORTA=$((PORTA + 1)); done
   mono stubs/SqlServer/bin/Release/net48/SqlServerStandIn.exe stubs/SqlServer/SqlServerStandIn.ini "Porta=$PORTA" "PastaDados=$1/dados" > "$1/sqlserver.log" 2>&1 &
-  SQLPID=$!
+  SQLPID=$!; trap 'kill $SQLPID 2>/dev/null || true' EXIT
   for _ in $(seq 50); do (echo > /dev/tcp/127.0.0.1/$PORTA) 2>/dev/null && return; sleep 0.2; done
 }
 
@@ -36,10 +36,10 @@ case "$1" in
   test)
     build
     dotnet build -c Release -v q -nologo -clp:ErrorsOnly tests/AdministradorComandas.Tests.vbproj
-    rm -rf "$ROOT/drive-tests"; drive "$ROOT/drive-tests"; sqlserver "$ROOT/drive-tests"; trap 'kill $SQLPID 2>/dev/null || true' EXIT
+    rm -rf "$ROOT/drive-tests"; sqlserver "$ROOT/drive-tests"; drive "$ROOT/drive-tests"
     cd "$ROOT/drive-tests" && x mono "$ROOT/tests/bin/Release/net48/AdministradorComandas.Tests.exe" ;;
   start)
-    build; drive "$ROOT/drive"; sqlserver "$ROOT/drive"
+    build; sqlserver "$ROOT/drive"; drive "$ROOT/drive"
     cd "$ROOT/drive" && x mono "$ROOT/src/bin/Release/net48/AdministradorComandas.exe" ;;
   *) echo "usage: bash run.sh build|test|start"; exit 2 ;;
 esac

@@ -324,7 +324,8 @@ Namespace Global.ClassesSelleRioNet
         End Function
 
         ' Takes the quantity off the item (product and counter on the number, unpaid; shared among its rows
-        ' in proportion); the rows that reach zero are removed. Quantity blank or 0: the whole item.
+        ' in proportion), and its discount in the same proportion; the rows that reach zero are removed.
+        ' Quantity blank or 0: the whole item.
         Public Function VendaExcluiProduto(ByVal ConexaoLocal As String, ByVal Conexao As String, ByVal Numero As String, ByVal Quantidade As String, ByVal CodigoProduto As String, ByVal Opcao5 As Boolean,
                 ByVal ContadorInteiros As String, ByVal Loja As String, ByVal Data As String, ByVal DataCaixa As String, ByVal Origem As Integer, ByVal Estado As String,
                 ByVal Tipo As String, ByVal Opcao13 As Boolean, ByVal Opcao14 As Boolean, ByVal Opcao15 As Boolean, ByVal Opcao16 As Boolean) As Boolean
@@ -333,7 +334,7 @@ Namespace Global.ClassesSelleRioNet
                 Dim Total As Double = CDbl2(Tabela(Conexao, "SELECT ISNULL(SUM([Quantidade]), 0) FROM [Movimentação]" & Item, "@Mesa", Num(Numero), "@Codigo", Num(CodigoProduto), "@Contador", Num(ContadorInteiros)).Rows(0)(0))
                 Dim Q As Double = CDbl2(Quantidade)
                 If Q <= 0 Or Q > Total Then Q = Total
-                If Total > 0 Then Grava(Conexao, "UPDATE [Movimentação] SET [Quantidade] = [Quantidade] - @Q * [Quantidade] / @Total" & Item, "@Q", Q, "@Total", Total, "@Mesa", Num(Numero), "@Codigo", Num(CodigoProduto), "@Contador", Num(ContadorInteiros))
+                If Total > 0 Then Grava(Conexao, "UPDATE [Movimentação] SET [Quantidade] = [Quantidade] - @Q * [Quantidade] / @Total, [Desconto] = [Desconto] - @Q * [Desconto] / @Total" & Item, "@Q", Q, "@Total", Total, "@Mesa", Num(Numero), "@Codigo", Num(CodigoProduto), "@Contador", Num(ContadorInteiros))
                 Grava(Conexao, "DELETE FROM [Movimentação]" & Item & " AND [Quantidade] <= 0.0001", "@Mesa", Num(Numero), "@Codigo", Num(CodigoProduto), "@Contador", Num(ContadorInteiros))
                 Return True
             Catch ex As Exception

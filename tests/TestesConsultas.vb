@@ -55,9 +55,8 @@ Public Module TestesConsultas
         Igual("0", Linha(Pedido("41Status.txt", "4141" & vbLf & "42" & vbLf & "E" & vbLf & "MESA"), 1), "outro terminal")
         Igual("1", Linha(Pedido("41Status.txt", "4141" & vbLf & "41" & vbLf & "L" & vbLf & "MESA"), 1), "libera")
         Igual("1", Linha(Pedido("41Status.txt", "4141" & vbLf & "42" & vbLf & "E" & vbLf & "MESA"), 1), "livre")
-        Igual(True, UsarCLS.ValidaStatusNumero(UsarCLS.ConexaoDados, "4142", "42", "MESA", False, False), "segunda trava")
-        Igual(True, UsarCLS.StatusNumeroDelete(UsarCLS.ConexaoDados, "0", "42", "MESA", False), "libera todas")
-        Igual(0L, CLng(Valor("SELECT COUNT(*) FROM [Status Números] WHERE [Terminal] = '42'")), "nenhuma trava")
+        Igual("Produto 41599 invalido !", Linha(Pedido("42pedido.txt", "1" & vbLf & "MESA" & vbLf & "42".PadRight(15) & "4142".PadRight(26) & "55".PadRight(13) & "41599".PadRight(13) & "1"), 1), "pedido recusado")
+        Igual("1", Linha(Pedido("41Status.txt", "4141" & vbLf & "41" & vbLf & "E" & vbLf & "MESA"), 1), "pedido recusado libera as travas do terminal")
     End Sub
 
     Public Sub Teste_Happyhour_recalcula_mesa_e_grupo()
@@ -78,7 +77,7 @@ Public Module TestesConsultas
         Dim D As Func(Of Integer, Integer, Double) = Function(M, C) CDbl(Valor("SELECT [Desconto] FROM [Movimentação] WHERE [Mesa] = " & M & " AND [Contador Inteiros] = " & C))
         Igual(10.0, D(4151, 1), "na hora") : Igual(0.0, D(4151, 2), "fora da hora") : Igual(0.0, D(4151, 3), "produto sem happy hour")
         Igual(4.0, D(4152, 1), "grupo") : Igual(5.0, D(4153, 1), "agrupada") : Igual(0.0, D(4154, 1), "outra mesa")
-        Igual(True, UsarCLS.HappyCalculaDesconto(UsarCLS.ConexaoDados, "4151", "1"), "sem horário")
+        Igual("1", Linha(Pedido("41Happyhour.txt", "4151" & vbLf & "4152"), 1), "sem horário")
         Igual(0.0, D(4151, 1), "sem horário, sem desconto")
     End Sub
 

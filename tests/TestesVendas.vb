@@ -27,7 +27,16 @@ Public Module TestesVendas
     End Function
 
     Private Function PedidoMesa(ByVal Nome As String, ByVal ParamArray Linhas() As String) As String
-        Return Linha(Pedido(Nome, Linhas.Length & vbNewLine & "MESA" & vbNewLine & String.Join(vbNewLine, Linhas)), 1)
+        Return PedidoDe("MESA", Nome, Linhas)
+    End Function
+
+    Private Function PedidoDe(ByVal Tipo As String, ByVal Nome As String, ByVal ParamArray Linhas() As String) As String
+        Return Linha(Pedido(Nome, Linhas.Length & vbNewLine & Tipo & vbNewLine & String.Join(vbNewLine, Linhas)), 1)
+    End Function
+
+    ' The Status request: E takes the number's typing lock for the terminal, L releases it.
+    Private Function Status(ByVal Mesa As String, ByVal Terminal As String, ByVal Acao As String) As String
+        Return Linha(Pedido(Terminal & "Status.txt", Mesa & vbNewLine & Terminal & vbNewLine & Acao & vbNewLine & "MESA"), 1)
     End Function
 
     Private Function Impressora(ByVal Nome As String) As String
@@ -50,8 +59,8 @@ Public Module TestesVendas
         For Each Parte As String In {"PEDIDO - MESA 5401", "CERVEJA", "SEM GELO", "AGUA"}
             Igual(True, Cozinha.Contains(Parte), Parte & " impresso: " & Cozinha)
         Next
-        Igual(True, UsarCLS.ValidaStatusNumero(UsarCLS.ConexaoDados, "5401", "59", "MESA", False, False), "número liberado")
-        UsarCLS.StatusNumeroDelete(UsarCLS.ConexaoDados, "5401", "59", "MESA", False)
+        Igual("1", Status("5401", "59", "E"), "número liberado")
+        Status("5401", "59", "L")
         Igual("1", PedidoMesa("52pedido.txt", Linha_("52", "5401", "5501", "1")), "segundo pedido")
         Igual(1, Contar("[Mesa] = 5401 AND [Contador Inteiros] = 3 AND [Terminal] = '52'"), "contador continua")
     End Sub
@@ -64,21 +73,65 @@ Public Module TestesVendas
         Igual("Produto 5599 invalido !", PedidoMesa("53pedido.txt", Linha_("53", "5402", "5501", "1"), Linha_("53", "5402", "5599", "1")), "desconhecido 2º")
         Igual("Incompleto !", PedidoMesa("53pedido.txt", Linha_("53", "5402", "5502", "0,5")), "meia sozinha")
         Igual("Não permite fração, produto: CERVEJA", PedidoMesa("53pedido.txt", Linha_("53", "5402", "5501", "0,5"), Linha_("53", "5402", "5501", "0,5")), "fração não permitida")
-        UsarCLS.ValidaStatusNumero(UsarCLS.ConexaoDados, "5402", "58", "MESA", False, False)
+        Produto(5504, "FEIJOADA", "30", 1, 0, Format(Now.AddHours(1), "HH:mm"), Format(Now.AddHours(2), "HH:mm"))
+        Igual("Fora horário, código: 5504", PedidoMesa("53pedido.txt", Linha_("53", "5402", "5504", "1")), "fora do horário")
+        Status("5402", "58", "E")
         Igual("Em digitação !", PedidoMesa("53pedido.txt", Linha_("53", "5402", "5501", "1")), "em digitação")
-        UsarCLS.StatusNumeroDelete(UsarCLS.ConexaoDados, "5402", "58", "MESA", False)
+        Status("5402", "58", "L")
         Igual(0, Contar("[Mesa] = 5402 OR [Terminal] = '53'"), "nada gravado")
     End Sub
 
-    Public Sub Teste_Pedido_duas_metades_um_contador()
+    Public Sub Teste_Pedido_metades_e_tercos_um_contador()
         Prepara()
         Igual("1", PedidoMesa("54pedido.txt", Linha_("54", "5404", "5501", "1"), Linha_("54", "5404", "5502", "0,5"), Linha_("54", "5404", "5502", "0,5"), Linha_("54", "5404", "5503", "1")), "pedido")
         Igual(2, Contar("[Mesa] = 5404 AND [Contador Inteiros] = 2 AND [Quantidade] = 0.5 AND [Código Produto] = 5502"), "metades: contador 2")
         Igual(1, Contar("[Mesa] = 5404 AND [Contador Inteiros] = 3 AND [Código Produto] = 5503"), "contador 3")
+        Igual("1", PedidoMesa("54pedido.txt", Linha_("54", "5413", "5502", "0,33"), Linha_("54", "5413", "5502", "0,33"), Linha_("54", "5413", "5502", "0,33")), "terços")
+        Igual(1, Contar("[Mesa] = 5413 AND [Contador Inteiros] = 1 AND [Quantidade] = 0.334"), "primeiro terço")
+        Igual(2, Contar("[Mesa] = 5413 AND [Contador Inteiros] = 1 AND [Quantidade] = 0.333"), "outros terços")
     End Sub
 
-    Private Function Conta(ByVal Nome As String, ByVal Mesa As String) As String
-        Return Linha(Pedido(Nome, "56" & vbNewLine & "1" & vbNewLine & "MESA" & vbNewLine & Mesa & vbNewLine & "ANA" & vbNewLine & "2" & vbNewLine & vbNewLine & vbNewLine & vbNewLine & "0" & vbNewLine), 1)
+    Public Sub Teste_Pedido_preco_de_promocao()
+        Prepara()
+        Produto(5505, "CHOPP", "9", 1, 0)
+        SQL("INSERT INTO [Promoções] ([Código Produto], [Loja], [Hora Inicial], [Hora Final], [Preço Promoção]) VALUES (5505, 1, '00:00', '23:59', 6.5)")
+        Dim Licenca As FieldInfo = GetType(Administrador_Comandas.FRM_Adm).Assembly.GetType("Administrador_Comandas.Funcoes_ADM").GetField("Licenca_Promo")
+        Igual("1", PedidoMesa("51pedido.txt", Linha_("51", "5411", "5505", "1")), "sem licença de promoção")
+        Licenca.SetValue(Nothing, True)
+        Try
+            Igual("1", PedidoMesa("51pedido.txt", Linha_("51", "5411", "5505", "1")), "com licença de promoção")
+        Finally
+            Licenca.SetValue(Nothing, False)
+        End Try
+        Igual(9.0, CDbl(Valor("SELECT [Preço] FROM [Movimentação] WHERE [Mesa] = 5411 AND [Contador Inteiros] = 1")), "preço de tabela")
+        Igual(6.5, CDbl(Valor("SELECT [Preço] FROM [Movimentação] WHERE [Mesa] = 5411 AND [Contador Inteiros] = 2")), "preço de promoção")
+    End Sub
+
+    ' Cards: 5421 limit 15, 5422 pre-paid with a balance of 9, 5423 a minor's, 5424 not generated.
+    Public Sub Teste_Pedido_cartao_limite_saldo_menor_e_geracao()
+        Prepara()
+        SQL("INSERT INTO [Cartoes Gerados] ([Cartão], [Limite]) VALUES (5421, 15)")
+        SQL("INSERT INTO [Cartoes Gerados] ([Cartão], [Código Cliente], [Loja Cliente], [Pre Pago]) VALUES (5422, 5422, 1, 1)")
+        SQL("INSERT INTO [Clientes] ([Código Cliente], [Loja], [Saldo Pré Pago]) VALUES (5422, 1, 9)")
+        SQL("INSERT INTO [Cartoes Gerados] ([Cartão], [Menor de Idade]) VALUES (5423, 1)")
+        Dim C As ClassesSelleRioNet.ClasseFuncoesGerais = UsarCLS()
+        C.Config_Cartao_Cadastro_Portaria = True : C.Config_Cartao_Necessario_Gerar_Cartoes = True : C.Config_Cartao_Limite = True : C.Config_Cartao_Pre_Pago = True : C.Config_Cartao_Controle_Menor_Idade = True
+        C.Config_Vendas_Cobrar_Servico = True : C.Config_Vendas_Valor_Servico = 10
+        Try
+            Igual("1", PedidoDe("CARTAO", "51pedido.txt", Linha_("51", "5421", "5501", "1")), "dentro do limite")
+            Igual("EXCEDE LIMITE !", PedidoDe("CARTAO", "51pedido.txt", Linha_("51", "5421", "5503", "1"), Linha_("51", "5421", "5503", "1")), "o pedido em digitação conta no limite")
+            Igual("EXCEDE SALDO  !", PedidoDe("CARTAO", "51pedido.txt", Linha_("51", "5422", "5501", "1")), "saldo não cobre o serviço")
+            Igual("MENOR DE IDADE!", PedidoDe("CARTAO", "51pedido.txt", Linha_("51", "5423", "5501", "1")), "menor de idade")
+            Igual("Cartão não gerado !", PedidoDe("CARTÃO", "51pedido.txt", Linha_("51", "5424", "5501", "1")), "cartão não gerado")
+        Finally
+            C.Config_Cartao_Cadastro_Portaria = False : C.Config_Cartao_Necessario_Gerar_Cartoes = False : C.Config_Cartao_Limite = False : C.Config_Cartao_Pre_Pago = False : C.Config_Cartao_Controle_Menor_Idade = False
+            C.Config_Vendas_Cobrar_Servico = False : C.Config_Vendas_Valor_Servico = 0
+        End Try
+        Igual(1, Contar("[Mesa] BETWEEN 5421 AND 5424"), "recusados nada gravam")
+    End Sub
+
+    Private Function Conta(ByVal Nome As String, ByVal Mesa As String, Optional ByVal Tipo As String = "MESA") As String
+        Return Linha(Pedido(Nome, "56" & vbNewLine & "1" & vbNewLine & Tipo & vbNewLine & Mesa & vbNewLine & "ANA" & vbNewLine & "2" & vbNewLine & vbNewLine & vbNewLine & vbNewLine & "0" & vbNewLine), 1)
     End Function
 
     Public Sub Teste_Conta_imprime_com_servico_e_fecha_a_mesa()
@@ -86,17 +139,25 @@ Public Module TestesVendas
         Item(5405, "MESA ABERTA", 5501, "CERVEJA", "2", "8.5", 1, 1)
         Item(5405, "MESA ABERTA", 5503, "AGUA", "1", "5", 2, 0)
         Item(5406, "MESA ABERTA", 5501, "CERVEJA", "2", "8.5", 1, 1)
-        Dim Antes As Integer = Impressora("CAIXA").Length
+        Item(5425, "MESA ABERTA", 5501, "CERVEJA", "1", "8.5", 1, 1)
+        SQL("INSERT INTO [Cartoes Gerados] ([Cartão], [Valor Consumação Homem], [Homem]) VALUES (5425, 30, 1)")
+        Dim Antes As Integer = Impressora("CAIXA").Length, Cartao As String = ""
         UsarCLS.Config_Vendas_Cobrar_Servico = True : UsarCLS.Config_Vendas_Valor_Servico = 10
         Try
             Igual("1", Conta("56Conta.txt", "5405"), "conta")
+            Dim Depois As Integer = Impressora("CAIXA").Length
+            UsarCLS.Config_Cartao_Cobrar_Consumacao = True : UsarCLS.Config_Cartao_Nao_Cobrar_Servico_Abaixo_Da_Consumacao = True
+            Igual("1", Conta("56Conta.txt", "5425", "CARTAO"), "cartão abaixo da consumação")
+            Cartao = Impressora("CAIXA").Substring(Depois)
         Finally
             UsarCLS.Config_Vendas_Cobrar_Servico = False : UsarCLS.Config_Vendas_Valor_Servico = 0
+            UsarCLS.Config_Cartao_Cobrar_Consumacao = False : UsarCLS.Config_Cartao_Nao_Cobrar_Servico_Abaixo_Da_Consumacao = False
         End Try
         Dim Caixa As String = Impressora("CAIXA").Substring(Antes)
         For Each Parte As String In {"CONTA - MESA 5405", "CERVEJA", "AGUA", "SUBTOTAL                           22,00", "SERVICO                             1,70", "TOTAL                              23,70", "POR PESSOA (2)                     11,85"}
             Igual(True, Caixa.Contains(Parte), Parte & " impresso: " & Caixa)
         Next
+        Igual(True, Cartao.Contains("CONSUMACAO MINIMA                  21,50") And Cartao.Contains("TOTAL                              30,00") And Not Cartao.Contains("SERVICO"), "consumação mínima sem serviço: " & Cartao)
         Igual("1", Linha(Pedido("56Fechado.txt", "5405"), 1), "fechado")
         Igual(True, Pedido("56Mapa.txt", "x").Contains("5405            MESA FECHADA"), "mapa")
         Igual("Conta fechada !", Conta("57Conta.txt", "5405"), "conta já fechada")
@@ -132,46 +193,34 @@ Public Module TestesVendas
         End Try
         Igual("1", Cancela("59Cancelamento.txt", "5407", "5501", ""), "item inteiro")
         Igual(0, Contar("[Mesa] = 5407"), "item removido")
-    End Sub
-
-    Public Sub Teste_Regras_de_preco_fracao_limite_saldo_e_consumacao()
-        Prepara()
-        Dim C As ClassesSelleRioNet.ClasseFuncoesGerais = UsarCLS(), Preco As String = ""
-        Produto(5504, "FEIJOADA", "30", 1, 0, Format(Now.AddHours(1), "HH:mm"), Format(Now.AddHours(2), "HH:mm"))
-        Produto(5505, "CHOPP", "9", 1, 0, Format(Now.AddHours(-1), "HH:mm"), Format(Now.AddHours(1), "HH:mm"))
-        Igual(False, C.VendaCalculoDesconto(C.ConexaoDados, "5504", 30, "1", False, Preco), "fora do horário")
-        SQL("INSERT INTO [Promoções] ([Código Produto], [Loja], [Hora Inicial], [Hora Final], [Preço Promoção]) VALUES (5505, 1, '00:00', '23:59', 6.5)")
-        Igual(True, C.VendaCalculoDesconto(C.ConexaoDados, "5505", 9, "1", False, Preco) And Preco = "9", "sem promoção: " & Preco)
-        Igual(True, C.VendaCalculoDesconto(C.ConexaoDados, "5505", 9, "1", True, Preco) And Preco = "6,5", "promoção: " & Preco)
-        Igual("0,334|0,333|0,667|0,666|0,5", C.ConverteQTDE("0,33", True) & "|" & C.ConverteQTDE("0,33", False) & "|" & C.ConverteQTDE("0,66", True) & "|" & C.ConverteQTDE("0,66", False) & "|" & C.ConverteQTDE("0,5", True), "terços")
-        Igual(True, C.VerificaVendaFracionada("2") And Not C.VerificaVendaFracionada("0,5"), "fração")
-        Item(5408, "MESA ABERTA", 5501, "CERVEJA", "1", "10", 1, 1)
-        Igual(True, C.ConsultaLimiteDisponivel("5408", "5", "15", False, False), "dentro do limite")
-        SQL("INSERT INTO [Movimentação] ([Mesa], [Encerrado], [Gerado], [Quantidade], [Preço]) VALUES (5410, 0, 0, 1, 10)")
-        Igual(False, C.ConsultaLimiteDisponivel("5410", "6", "15", False, False), "em digitação conta")
-        Igual(False, C.ConsultaLimiteDisponivel("5408", "6", "15", False, False), "passa o limite")
-        SQL("INSERT INTO [Clientes] ([Código Cliente], [Loja], [Saldo Pré Pago]) VALUES (901, 1, 20)")
-        Igual(True, C.ConsultaSaldoDisponivel("5408", "5", "901", "1", False, True, False, False, 10, True), "saldo cobre")
-        Igual(False, C.ConsultaSaldoDisponivel("5408", "9", "901", "1", False, True, False, False, 10, True), "saldo não cobre")
-        Igual(True, C.ConsultaSaldoDisponivel("5408", "9", "901", "1", False, True, False, False, 10, False), "sem serviço")
-        SQL("INSERT INTO [Cartoes Gerados] ([Cartão], [Consumação], [Valor Consumação Homem], [Homem]) VALUES (5408, 50, 5, 1)")
-        Igual(0.0, C.CalculaDIFF_CONSUMO(True, "CARTÃO", "", "", True, "5408", True, "1", C.ConexaoDados), "abaixo da consumação")
-        Igual(1.0, C.CalculaDIFF_CONSUMO(True, "CARTAO", "", "", False, "5408", True, "1", C.ConexaoDados), "acima da consumação")
-        Igual(1.0, C.CalculaDIFF_CONSUMO(True, "CARTAO", "", "", True, "5408", False, "1", C.ConexaoDados), "cobra abaixo")
+        Item(5412, "MESA ABERTA", 5501, "CERVEJA", "2", "8.5", 1, 1)
+        SQL("UPDATE [Movimentação] SET [Data Movimento] = '2024-05-10 18:00:00' WHERE [Mesa] = 5412")
+        SQL("INSERT INTO [Happy Hour] ([Loja], [Código Produto], [Desconto]) VALUES (1, 5501, 50)")
+        UsarCLS.Config_Happy_Hour_Hora_Inicio = "17:00" : UsarCLS.Config_Happy_Hour_Hora_Fim = "19:00"
+        Try
+            Igual("1", Linha(Pedido("57Happyhour.txt", "5412" & vbNewLine), 1), "happy hour")
+        Finally
+            UsarCLS.Config_Happy_Hour_Hora_Inicio = "" : UsarCLS.Config_Happy_Hour_Hora_Fim = ""
+        End Try
+        Igual("8,50", Linha(Pedido("57Aberto.txt", "5412"), 3), "aberto com desconto")
+        Igual("1", Cancela("57Cancelamento.txt", "5412", "5501", "1"), "cancela um de dois")
+        Igual(4.25, CDbl(Valor("SELECT [Desconto] FROM [Movimentação] WHERE [Mesa] = 5412")), "desconto proporcional")
+        Igual("4,25", Linha(Pedido("57Aberto.txt", "5412"), 3), "aberto depois do cancelamento")
     End Sub
 
     Public Sub Teste_Conta_com_GECF_vai_para_o_banco()
         Prepara()
-        Dim C As ClassesSelleRioNet.ClasseFuncoesGerais = UsarCLS()
         Item(5409, "MESA ABERTA", 5501, "CERVEJA", "1", "8.5", 1, 1)
         Dim Antes As Integer = Impressora("CAIXA").Length
-        C.FrmVenda = "MESA"
-        Igual(True, C.NumeroContaInsert(C.ConexaoDados, "5409", "1", "", False, "", "0", "", True, False, "Rot: 5", "C:\Ms\Sellerionet\Sellerionet.ini", "", "", "TERMINAL 59", "", "MESA FECHADA", "0", "59", "", "", True, False, "", "", "", "", "", "", False, False, False, ""), "conta")
-        Igual(True, C.TextoCaixaECF.Contains("TOTAL                               8,50"), "G-ECF: " & C.TextoCaixaECF)
+        UsarCLS.Config_Perifericos_Modelo_ECF = "G-ECF"
+        Try
+            Igual("1", Conta("59Conta.txt", "5409"), "conta")
+        Finally
+            UsarCLS.Config_Perifericos_Modelo_ECF = ""
+        End Try
         Igual(Antes, Impressora("CAIXA").Length, "nada impresso")
-        Igual(True, C.GravaBancoGECF(C.ConexaoDados, False, "0002", CStr(Now), "PC", "", "", False, False, False, 0, 0, 0, 0, 0, 0, 0, 0, False, "5409", C.TextoCaixaECF, "", "", "", "MESA", "", 0, True, "", "", False, 0, 0, False, "CONFER. DE MESA"), "grava G-ECF")
-        Igual(1, CInt(Valor("SELECT COUNT(*) FROM [Impressos GECF] WHERE [Número] = 5409 AND [Descrição] = 'CONFER. DE MESA' AND [Impresso] = 0 AND [Texto] LIKE '%CERVEJA%'")), "fila do G-ECF")
-        C.TextoCaixaECF = ""
+        Igual(1, CInt(Valor("SELECT COUNT(*) FROM [Impressos GECF] WHERE [Número] = 5409 AND [Descrição] = 'CONFER. DE MESA' AND [Impresso] = 0 AND [Texto] LIKE '%TOTAL                               8,50%'")), "fila do G-ECF")
+        Igual("1", Linha(Pedido("59Fechado.txt", "5409"), 1), "mesa fechada")
     End Sub
 
 End Module

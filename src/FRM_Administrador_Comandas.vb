@@ -1020,6 +1020,7 @@ Partial Public Class FRM_Adm
                 End If
 
                 ParteAtual = ""
+                PrecoMaior = 0
                 Contador_Inteiros_Atual = UsarCLS.CDbl2(UsarCLS.ValidaContadorMaximo(UsarCLS.ConexaoDados, Numero))
                 Dim qtde As Integer
 
@@ -1156,7 +1157,7 @@ Partial Public Class FRM_Adm
         Dim Cliente As String = ReadLine(TextoPocket, 7).Trim
         Dim Endereco As String = ReadLine(TextoPocket, 8).Trim
         Dim Pre_Pago As String = ReadLine(TextoPocket, 9).Trim
-        Dim Menor_Idade As Boolean = CBool(ReadLine(TextoPocket, 10).Trim)
+        Dim Menor_Idade As Boolean = UsarCLS.CBool2(ReadLine(TextoPocket, 10).Trim)
         Dim Vendedor_Cadastro As String = ReadLine(TextoPocket, 11).Trim
 
         Try

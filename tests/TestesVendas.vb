@@ -89,6 +89,15 @@ Public Module TestesVendas
         Igual("1", PedidoMesa("54pedido.txt", Linha_("54", "5413", "5502", "0,33"), Linha_("54", "5413", "5502", "0,33"), Linha_("54", "5413", "5502", "0,33")), "terços")
         Igual(1, Contar("[Mesa] = 5413 AND [Contador Inteiros] = 1 AND [Quantidade] = 0.334"), "primeiro terço")
         Igual(2, Contar("[Mesa] = 5413 AND [Contador Inteiros] = 1 AND [Quantidade] = 0.333"), "outros terços")
+        Produto(5506, "PIZZA BROTO", "30", 1, 1)
+        UsarCLS.Config_Vendas_Cobrar_Fracoes_Pelo_Preco_Maior = True
+        Try
+            Igual("Incompleto !", PedidoMesa("54pedido.txt", Linha_("54", "5414", "5502", "0,5")), "meia de 40 recusada")
+            Igual("1", PedidoMesa("54pedido.txt", Linha_("54", "5414", "5506", "0,5"), Linha_("54", "5414", "5506", "0,5")), "metades de 30")
+        Finally
+            UsarCLS.Config_Vendas_Cobrar_Fracoes_Pelo_Preco_Maior = False
+        End Try
+        Igual(2, Contar("[Mesa] = 5414 AND [Preço] = 30"), "preço maior só do pedido gravado")
     End Sub
 
     Public Sub Teste_Pedido_preco_de_promocao()
@@ -130,8 +139,8 @@ Public Module TestesVendas
         Igual(1, Contar("[Mesa] BETWEEN 5421 AND 5424"), "recusados nada gravam")
     End Sub
 
-    Private Function Conta(ByVal Nome As String, ByVal Mesa As String, Optional ByVal Tipo As String = "MESA") As String
-        Return Linha(Pedido(Nome, "56" & vbNewLine & "1" & vbNewLine & Tipo & vbNewLine & Mesa & vbNewLine & "ANA" & vbNewLine & "2" & vbNewLine & vbNewLine & vbNewLine & vbNewLine & "0" & vbNewLine), 1)
+    Private Function Conta(ByVal Nome As String, ByVal Mesa As String, Optional ByVal Tipo As String = "MESA", Optional ByVal MenorIdade As String = "0") As String
+        Return Linha(Pedido(Nome, "56" & vbNewLine & "1" & vbNewLine & Tipo & vbNewLine & Mesa & vbNewLine & "ANA" & vbNewLine & "2" & vbNewLine & vbNewLine & vbNewLine & vbNewLine & MenorIdade & vbNewLine), 1)
     End Function
 
     Public Sub Teste_Conta_imprime_com_servico_e_fecha_a_mesa()
@@ -166,6 +175,8 @@ Public Module TestesVendas
         Caixa = Impressora("CAIXA").Substring(Antes)
         Igual(False, Caixa.Contains("SERVICO"), "sem serviço: " & Caixa)
         Igual(True, Caixa.Contains("TOTAL                              17,00"), "total: " & Caixa)
+        Item(5408, "MESA ABERTA", 5503, "AGUA", "1", "5", 1, 0)
+        Igual("1", Conta("58Conta.txt", "5408", , ""), "linha 10 vazia")
     End Sub
 
     Private Function Cancela(ByVal Nome As String, ByVal Mesa As String, ByVal Codigo As String, ByVal Qtde As String) As String

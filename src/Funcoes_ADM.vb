@@ -8,7 +8,7 @@ Imports System.Math
 Module Funcoes_ADM
 
 
-    Public Declare Function GetWindow Lib "user32" (ByVal hwnd As Integer, ByVal wCmd As Short) As Short
+    Public Declare Function GetWindow Lib "user32" (ByVal hwnd As Integer, ByVal wCmd As Short) As Integer
     Public Declare Function GetWindowText Lib "user32" Alias "GetWindowTextA" (ByVal hwnd As Integer, ByVal lpString As String, ByVal cch As Integer) As Integer
     Public Declare Function GetWindowTextLength Lib "user32" Alias "GetWindowTextLengthA" (ByVal hwnd As Integer) As Integer
 
@@ -256,10 +256,12 @@ Module Funcoes_ADM
 
         Dim Contador As Integer
         ValidaArquivoLiberado = False
+        Dim Renomeado As Boolean = False
         Contador = 0
         Do
             Try
-                Rename(Caminho + Arquivo, Caminho + ArquivoTMP)
+                If Not Renomeado Then Rename(Caminho + Arquivo, Caminho + ArquivoTMP)
+                Renomeado = True
                 Rename(Caminho + ArquivoTMP, Caminho + Arquivo)
             Catch ex As Exception
                 Contador = Contador + 1
@@ -546,7 +548,7 @@ Fim:
             ProdutoInsert = True
 
         Catch ex As Exception
-
+            MensagemErro = ex.Message
         End Try
 
     End Function

@@ -101,7 +101,8 @@ Partial Public Class FRM_Adm
             UsarCLS.ConfiguracaoMrCHEF(False)
 
         Catch ex As Exception
-
+            UsarCLS.MontaMsgErro(ex.Message, True)
+            UsarCLS.MontaInsertErro(ex.Message)
         End Try
     End Sub
     Private Sub ExitSelect(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -377,9 +378,13 @@ Partial Public Class FRM_Adm
                     Dim CM As SqlCommand
                     CM = New SqlCommand(texto_comando, CN)
                     CM.CommandTimeout = 0
-                    CM.Connection.Open()
-                    CM.ExecuteNonQuery()
-                    CM.Connection.Close()
+                    Try
+                        CM.Connection.Open()
+                        CM.ExecuteNonQuery()
+                    Finally
+                        CM.Dispose()
+                        CN.Dispose()
+                    End Try
 
                     RESPOSTA = CInt(1)
                 Catch ex As Exception
@@ -672,7 +677,7 @@ Partial Public Class FRM_Adm
                 Dim Versao As String = ReadLine(TextoArquivo, 5)
                 Dim str As String
 
-                If UsarCLS.ProcuraCampos("Coletor", "GUID", "", "", "", "", "", "", "", "", UsarCLS.ConexaoDadosLocal, "Execute Coletores_Select " & UsarCLS.crtNumero(Coletor) & ",''", False) Then
+                If UsarCLS.ProcuraCampos("Coletor", "Versão", "", "", "", "", "", "", "", "", UsarCLS.ConexaoDadosLocal, "Execute Coletores_Select " & UsarCLS.crtNumero(Coletor) & ",''", False) Then
                     If UCase(UsarCLS.Retorno2) = UCase(Versao) Then
                         RESPOSTA = "1"
                     Else
@@ -1362,7 +1367,7 @@ Partial Public Class FRM_Adm
         End Try
     End Function
     Private Sub FRM_Adm_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        If Not File.Exists("c:\ms\sellerionet\menu.txt") Then
+        If File.Exists("c:\ms\sellerionet\menu.txt") Then
             Try
                 File.Delete("c:\ms\sellerionet\menu.txt")
             Catch ex As Exception

@@ -216,13 +216,13 @@ Partial Public Class FRM_Adm
                 End Try
 
                 If Not UsarCLS.ProcuraCampoBD1("Nome Cliente", UsarCLS.ConexaoDados, "SELECT [Nome Cliente] FROM [Cartoes Gerados] WHERE [Cartão] = " & crtNumero(ReadLine(TextoArquivo, 1)), False) Then
-                    RESPOSTA = CInt(0) & vbNewLine
+                    RESPOSTA = "0" & vbNewLine
                     RESPOSTA &= "Erro ao procurar nome"
                 ElseIf Trim(UsarCLS.Retorno1) = "" Then
-                    RESPOSTA = CInt(0) & vbNewLine
+                    RESPOSTA = "0" & vbNewLine
                     RESPOSTA &= "Nome não encontrado"
                 Else
-                    RESPOSTA = CInt(1) & vbNewLine
+                    RESPOSTA = "1" & vbNewLine
                     RESPOSTA &= UsarCLS.Retorno1
                 End If
 
@@ -240,12 +240,12 @@ Partial Public Class FRM_Adm
 
                 If Pocket = "ESPERA" Then
                     If Not UsarCLS.PasswordEsperaPRT(UsarCLS.ConexaoDados, Trim(ReadLine(TextoArquivo, 2)), Trim(ReadLine(TextoArquivo, 3)), "CAIXA", "Pk:" & Trim(ReadLine(TextoArquivo, 5)), Trim(ReadLine(TextoArquivo, 4)), Trim(ReadLine(TextoArquivo, 5)), UsarCLS.Config_Perifericos_Modelo_ECF, Trim(ReadLine(TextoArquivo, 6))) Then
-                        RESPOSTA = CInt(0)
+                        RESPOSTA = "0"
                     Else
-                        RESPOSTA = CInt(1)
+                        RESPOSTA = "1"
                     End If
                 Else
-                    RESPOSTA = CInt(0)
+                    RESPOSTA = "0"
                 End If
 
             ElseIf InStr(fi.Name, "Espera") > 0 Then
@@ -287,10 +287,10 @@ Partial Public Class FRM_Adm
 
                     End Try
 
-                    RESPOSTA = CInt(1) & UsarCLS.qln & CInt(I + 2) & UsarCLS.qln & RESPOSTA
+                    RESPOSTA = "1" & UsarCLS.qln & (I + 2) & UsarCLS.qln & RESPOSTA
 
                 Catch ex As Exception
-                    RESPOSTA = CInt(0) & UsarCLS.qln & ex.Message & UsarCLS.qln & RESPOSTA
+                    RESPOSTA = "0" & UsarCLS.qln & ex.Message & UsarCLS.qln & RESPOSTA
                 End Try
 
             ElseIf InStr(fi.Name, "Retorno") > 0 Then
@@ -307,9 +307,9 @@ Partial Public Class FRM_Adm
                 Dim TheSQL As String = Trim(ReadLine(TextoArquivo, 2))
 
                 If Not UsarCLS.ProcuraCampoBD1(TheType, UsarCLS.ConexaoDados, TheSQL, False) Then
-                    RESPOSTA = CInt(0)
+                    RESPOSTA = "0"
                 Else
-                    RESPOSTA = CInt(1) & UsarCLS.qln
+                    RESPOSTA = "1" & UsarCLS.qln
                     RESPOSTA &= UsarCLS.Retorno1
                 End If
 
@@ -325,15 +325,15 @@ Partial Public Class FRM_Adm
 
                 If UCase(Trim(ReadLine(TextoArquivo, 3))) <> "E" Then
                     If Not UsarCLS.StatusNumeroDelete(UsarCLS.ConexaoDados, Trim(ReadLine(TextoArquivo, 1)), Trim(ReadLine(TextoArquivo, 2)), Trim(ReadLine(TextoArquivo, 4)), False) Then
-                        RESPOSTA = CInt(0)
+                        RESPOSTA = "0"
                     Else
-                        RESPOSTA = CInt(1)
+                        RESPOSTA = "1"
                     End If
                 Else
                     If Not UsarCLS.ValidaStatusNumero(UsarCLS.ConexaoDados, Trim(ReadLine(TextoArquivo, 1)), Trim(ReadLine(TextoArquivo, 2)), Trim(ReadLine(TextoArquivo, 4)), False, False) Then
-                        RESPOSTA = CInt(0)
+                        RESPOSTA = "0"
                     Else
-                        RESPOSTA = CInt(1)
+                        RESPOSTA = "1"
                     End If
                 End If
 
@@ -350,13 +350,13 @@ Partial Public Class FRM_Adm
                 Dim texto_grupo As String = Trim(ReadLine(TextoArquivo, 2))
 
                 If Not UsarCLS.HappyCalculaDesconto(UsarCLS.ConexaoDados, texto_numero, UsarCLS.ConfigLoja) Then
-                    RESPOSTA = CInt(0)
+                    RESPOSTA = "0"
                 ElseIf Not UsarCLS.HappyGroupProduto(UsarCLS.ConexaoDados, texto_grupo, UsarCLS.ConfigLoja) Then
-                    RESPOSTA = CInt(0)
+                    RESPOSTA = "0"
                 ElseIf Not UsarCLS.HappyCalculaDesconto(UsarCLS.ConexaoDados, texto_grupo, UsarCLS.ConfigLoja) Then
-                    RESPOSTA = CInt(0)
+                    RESPOSTA = "0"
                 Else
-                    RESPOSTA = CInt(1)
+                    RESPOSTA = "1"
                 End If
             ElseIf InStr(fi.Name, "Comando") > 0 Then
 
@@ -386,9 +386,9 @@ Partial Public Class FRM_Adm
                         CN.Dispose()
                     End Try
 
-                    RESPOSTA = CInt(1)
+                    RESPOSTA = "1"
                 Catch ex As Exception
-                    RESPOSTA = CInt(0) & UsarCLS.qln
+                    RESPOSTA = "0" & UsarCLS.qln
                     RESPOSTA &= ex.Message
                 End Try
 
@@ -403,11 +403,11 @@ Partial Public Class FRM_Adm
                 End Try
 
                 If Not UsarCLS.ValidaNumeroAberto(UsarCLS.ConexaoDados, ReadLine(TextoArquivo, 1)) Then
-                    RESPOSTA = CInt(0)
+                    RESPOSTA = "0"
                 ElseIf UsarCLS.CDbl2(UsarCLS.Retorno1) = 0 Then
-                    RESPOSTA = CInt(0)
+                    RESPOSTA = "0"
                 Else
-                    RESPOSTA = CInt(1) & UsarCLS.qln
+                    RESPOSTA = "1" & UsarCLS.qln
                     RESPOSTA &= UsarCLS.Retorno1 & UsarCLS.qln
                     RESPOSTA &= UsarCLS.Retorno2
                 End If
@@ -455,10 +455,10 @@ Partial Public Class FRM_Adm
 
                     End Try
 
-                    RESPOSTA = CInt(1) & UsarCLS.qln & CInt(I + 2) & UsarCLS.qln & RESPOSTA
+                    RESPOSTA = "1" & UsarCLS.qln & (I + 2) & UsarCLS.qln & RESPOSTA
 
                 Catch ex As Exception
-                    RESPOSTA = CInt(0) & UsarCLS.qln & ex.Message & UsarCLS.qln & RESPOSTA
+                    RESPOSTA = "0" & UsarCLS.qln & ex.Message & UsarCLS.qln & RESPOSTA
                 End Try
 
             ElseIf InStr(fi.Name, "Valida") > 0 Then
@@ -474,7 +474,7 @@ Partial Public Class FRM_Adm
                 If Not UsarCLS.ValidaNumeroMC(Trim(ReadLine(TextoArquivo, 1)), False, Trim(ReadLine(TextoArquivo, 2))) Then
                     RESPOSTA = UsarCLS.MENSAGEM_ERRO
                 Else
-                    RESPOSTA = CInt(1)
+                    RESPOSTA = "1"
                 End If
 
             ElseIf InStr(fi.Name, "Fechado") > 0 Then
@@ -488,9 +488,9 @@ Partial Public Class FRM_Adm
                 End Try
 
                 If Not UsarCLS.ValidaNumeroFechado(UsarCLS.ConexaoDados, ReadLine(TextoArquivo, 1)) Then
-                    RESPOSTA = CInt(0)
+                    RESPOSTA = "0"
                 Else
-                    RESPOSTA = CInt(1)
+                    RESPOSTA = "1"
                 End If
 
             ElseIf InStr(fi.Name, "Agrupado") > 0 Then
@@ -570,10 +570,10 @@ Partial Public Class FRM_Adm
 
                     End Try
 
-                    RESPOSTA = CInt(1) & UsarCLS.qln & CInt(I + 2) & UsarCLS.qln & RESPOSTA
+                    RESPOSTA = "1" & UsarCLS.qln & (I + 2) & UsarCLS.qln & RESPOSTA
 
                 Catch ex As Exception
-                    RESPOSTA = CInt(0) & UsarCLS.qln & ex.Message & UsarCLS.qln & RESPOSTA
+                    RESPOSTA = "0" & UsarCLS.qln & ex.Message & UsarCLS.qln & RESPOSTA
                 End Try
             ElseIf InStr(fi.Name, "Cardapio") > 0 Then
 
@@ -586,9 +586,9 @@ Partial Public Class FRM_Adm
                 End Try
 
                 If UCase(UsarCLS.ServidorDados) = UCase(UsarCLS.ServidorDadosLocal) Then
-                    RESPOSTA = CInt(1)
+                    RESPOSTA = "1"
                 ElseIf CopiaBD() Then
-                    RESPOSTA = CInt(1)
+                    RESPOSTA = "1"
                 Else
                     RESPOSTA = MensagemErro
                 End If
@@ -922,9 +922,7 @@ Partial Public Class FRM_Adm
     End Sub
     Private Sub Finaliza()
         Try
-            Dim Resposta As String
-            Resposta = CStr(MsgBox("Deseja encerrar o administrador de comandas ?", MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "Administrador de Comandas"))
-            If Resposta = CStr(vbNo) Then
+            If MsgBox("Deseja encerrar o administrador de comandas ?", MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "Administrador de Comandas") = vbNo Then
                 Exit Sub
             End If
 
@@ -1158,7 +1156,7 @@ Partial Public Class FRM_Adm
         Dim Numero As String = ReadLine(TextoPocket, 4).Trim
         Dim Nome As String = ReadLine(TextoPocket, 5).Trim
         Dim Num_Pessoas As String = ReadLine(TextoPocket, 6).Trim
-        Dim Servico As String = CStr(0)
+        Dim Servico As String = "0"
         Dim Cliente As String = ReadLine(TextoPocket, 7).Trim
         Dim Endereco As String = ReadLine(TextoPocket, 8).Trim
         Dim Pre_Pago As String = ReadLine(TextoPocket, 9).Trim

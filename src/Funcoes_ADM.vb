@@ -417,7 +417,7 @@ Fim:
 
             '##########################################################################################
             'rotina que tem por objetivo acertar a quantidade quando for fração
-            If UsarCLS.CDbl2(QuantidadeTexto) = CDbl("0,5") Or UsarCLS.CDbl2(QuantidadeTexto) = CDbl("0,25") Or UsarCLS.CDbl2(QuantidadeTexto) = CDbl("0,75") Or UsarCLS.CDbl2(QuantidadeTexto) = CDbl("0,33") Or UsarCLS.CDbl2(QuantidadeTexto) = CDbl("0,66") Then
+            If UsarCLS.CDbl2(QuantidadeTexto) = 0.5 Or UsarCLS.CDbl2(QuantidadeTexto) = 0.25 Or UsarCLS.CDbl2(QuantidadeTexto) = 0.75 Or UsarCLS.CDbl2(QuantidadeTexto) = 0.33 Or UsarCLS.CDbl2(QuantidadeTexto) = 0.66 Then
                 'rotina em teste em 18/12
                 'SE PARTEATUAL FOR DIFERENTE DE 0 ou 0,666 MANDAR SEM TIRADA DA DIREITA
 
@@ -599,7 +599,7 @@ Fim:
     Public Function DeletaRegistros(ByRef terminal As Short) As Boolean
         DeletaRegistros = False
 
-        If UsarCLS.ProdutoCanceloF8(CStr(0), CStr(terminal)) Then
+        If UsarCLS.ProdutoCanceloF8("0", CStr(terminal)) Then
             DeletaRegistros = True
         End If
     End Function
@@ -734,7 +734,7 @@ Fim:
                         AutorizaVisualizacao = 1
                     End If
 
-                    If Not UsarCLS.ChecaDireitoAcesso(FRM, Operador, CStr(1), AutorizaInclusao, AutorizaGravacao, AutorizaExclusao, AutorizaVisualizacao) Then
+                    If Not UsarCLS.ChecaDireitoAcesso(FRM, Operador, "1", AutorizaInclusao, AutorizaGravacao, AutorizaExclusao, AutorizaVisualizacao) Then
                         ChecaInicioPrograma = False
                         Exit Function
                     End If

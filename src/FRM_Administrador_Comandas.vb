@@ -21,7 +21,7 @@ Partial Public Class FRM_Adm
         Application.Run(New FRM_Adm)
     End Sub
     Private WithEvents NotifyIcon As System.Windows.Forms.NotifyIcon
-    Private mSmileIcon As System.Drawing.Icon = New System.Drawing.Icon(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & "\Comandas.ico")
+    Private mComandasIcon As System.Drawing.Icon = New System.Drawing.Icon(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & "\Comandas.ico")
     Private mMenuItems(2) As MenuItem
     Public Sub New()
         MyBase.New()
@@ -114,7 +114,7 @@ Partial Public Class FRM_Adm
     End Sub
     Public Sub Initializenotifyicon()
         NotifyIcon = New System.Windows.Forms.NotifyIcon()
-        NotifyIcon.Icon = mSmileIcon
+        NotifyIcon.Icon = mComandasIcon
         NotifyIcon.Text = "Gerenciador de Comandas - SelleRio.net"
 
         NotifyIcon.Visible = True
@@ -303,10 +303,10 @@ Partial Public Class FRM_Adm
 
                 End Try
 
-                Dim TheType As String = Trim(ReadLine(TextoArquivo, 1))
-                Dim TheSQL As String = Trim(ReadLine(TextoArquivo, 2))
+                Dim Campo As String = Trim(ReadLine(TextoArquivo, 1))
+                Dim Consulta As String = Trim(ReadLine(TextoArquivo, 2))
 
-                If Not UsarCLS.ProcuraCampoBD1(TheType, UsarCLS.ConexaoDados, TheSQL, False) Then
+                If Not UsarCLS.ProcuraCampoBD1(Campo, UsarCLS.ConexaoDados, Consulta, False) Then
                     RESPOSTA = "0"
                 Else
                     RESPOSTA = "1" & UsarCLS.qln
@@ -934,7 +934,7 @@ Partial Public Class FRM_Adm
     End Sub
     Private Function GravaPedido(ByVal PocketTxt As String) As Boolean
 
-        Dim NumeroPocket As Integer = CInt(Trim(ReadLine(PocketTxt, 1)))
+        Dim qtde_pocket As Integer = CInt(Trim(ReadLine(PocketTxt, 1)))
         Dim Comanda As String = Trim(ReadLine(PocketTxt, 2).Trim)
 
         Dim qtde_clientes_txt As String
@@ -948,7 +948,7 @@ Partial Public Class FRM_Adm
         Dim linha As Object
         Dim codigo_produto As String
         Dim qtde_produto As String
-        Dim preco_produto As String
+        Dim atendente_produto As String
         Dim cortesia_produto As String
         Dim tempo_produto As String
         Dim contador_produto As String
@@ -963,7 +963,7 @@ Partial Public Class FRM_Adm
 
         Try
 
-            If NumeroPocket = 0 Then
+            If qtde_pocket = 0 Then
                 GravaPedido = False
             Else
                 UsarCLS.FrmVenda = Comanda
@@ -1027,13 +1027,13 @@ Partial Public Class FRM_Adm
                 Contador_Inteiros_Atual = UsarCLS.CDbl2(UsarCLS.ValidaContadorMaximo(UsarCLS.ConexaoDados, Numero))
                 Dim qtde As Integer
 
-                For qtde = 3 To NumeroPocket + 2
+                For qtde = 3 To qtde_pocket + 2
 
                     strped = ReadLine(PocketTxt, CShort(qtde))
 
                     linha = Mid(strped, 11, 5).Trim
                     contador_produto = Mid(strped, 29, 13).Trim
-                    preco_produto = Mid(strped, 42, 13).Trim
+                    atendente_produto = Mid(strped, 42, 13).Trim
                     codigo_produto = Mid(strped, 55, 13).Trim
                     qtde_produto = Mid(strped, 68, 13).Trim
                     tempo_produto = Mid(strped, 81, 100).Trim
@@ -1052,7 +1052,7 @@ Partial Public Class FRM_Adm
                         Contador_Inteiros_Atual += 1
                         If contador_produto = "" Then contador_produto = "0"
                         MensagemErro = ""
-                        If Not ProdutoInsert(Vendedor, Numero, contador_produto, preco_produto, codigo_produto, qtde_produto, Contador_Inteiros_Atual, Nome_Principal, Cliente_Principal, tempo_produto, limite_homen, qtde_clientes_txt, PrePago_Principal, MenorIdade_Principal) Then
+                        If Not ProdutoInsert(Vendedor, Numero, contador_produto, atendente_produto, codigo_produto, qtde_produto, Contador_Inteiros_Atual, Nome_Principal, Cliente_Principal, tempo_produto, limite_homen, qtde_clientes_txt, PrePago_Principal, MenorIdade_Principal) Then
                             CancelaTudo(Vendedor)
                             If MensagemErro = "" Then MensagemErro = "Erro ao gravar !"
                             Exit Try

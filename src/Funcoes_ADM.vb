@@ -772,15 +772,12 @@ Fim:
     Public Function Findtask(ByRef f As System.Windows.Forms.Form, ByRef Nome As String) As Boolean
         Try
             Findtask = False
-            Dim PosAtu As Object
-            Dim hWnd As Object = GetWindow(f.Handle.ToInt32, 0)
-            Dim hTask As Object = 0
-            Dim Qt As Object = 0
+            Dim hWnd As Integer = GetWindow(f.Handle.ToInt32, 0)
+            Dim hTask As Integer = 0
             Dim Caption As String
-            Dim lenCaption As Object
+            Dim lenCaption As Integer
 
             While hWnd <> 0
-                Qt += 1
                 lenCaption = GetWindowTextLength(hWnd)
                 Caption = Space(lenCaption + 1)
                 lenCaption = GetWindowText(hWnd, Caption, lenCaption + 1)
@@ -788,7 +785,6 @@ Fim:
                 If lenCaption > 0 Then
                     If Caption = Nome + Chr(0) Then
                         hTask = hWnd
-                        PosAtu = PosAtu + 1
                     End If
                 End If
 
